@@ -1,0 +1,4 @@
+Imports NUnit.Framework
+<TestFixture()> Public Class RegistryUtilTest
+
+End Class

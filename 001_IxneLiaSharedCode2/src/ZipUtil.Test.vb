@@ -1,0 +1,46 @@
+Imports NUnit.Framework
+Imports System.IO
+
+<TestFixture()> _
+Public Class ZipUtilTest
+    Inherits IxneLiaTest
+
+    Dim myTestDirectory As String = Nothing
+    Dim myTempDirectory As String = Nothing
+
+    <Test()> _
+    Public Sub ExtractZipFile()
+        Dim zipFilename As String = Path.Combine(myTestDirectory, "zipTest.zip")
+        ZipUtil.extractZipFile(zipFilename, myTempDirectory)
+        ' The test archive holds three top-level entries, and SetUp empties the folder so only
+        ' extracted files count.
+        Assert.AreEqual(3, Directory.GetFiles(myTempDirectory).Length)
+    End Sub
+
+    <Test()> _
+    Public Sub ReplaceZipEntry()
+        Dim zipFilename As String = Path.Combine(myTestDirectory, "zipTest.zip")
+        Dim newZipFilename As String = Path.Combine(myTempDirectory, "zipTest.zip")
+        Dim entryName As String = "2.txt"
+        ' The test works on a copy so the shared test archive stays unchanged.
+        File.Copy(zipFilename, newZipFilename)
+        Dim oldZipBytes As Byte() = FileUtil.ReadFile(newZipFilename)
+        Dim newEntryBytes As Byte() = New Byte() {CByte(51), CByte(51)}
+        ZipUtil.replaceZipEntry(newZipFilename, entryName, newEntryBytes)
+        Dim newZipBytes As Byte() = FileUtil.ReadFile(newZipFilename)
+        Dim entryFromNewZipBytes As Byte() = ZipUtil.getZipEntry(newZipBytes, entryName)
+        Assert.AreEqual(newEntryBytes, entryFromNewZipBytes)
+
+    End Sub
+
+    <SetUp()> _
+    Public Sub SetUp()
+        myTestDirectory = Path.Combine(TestDataDirectory, "SharedCode2\ZipUtil")
+        myTempDirectory = Path.Combine(TemporaryDirectory, "SharedCode2\ZipUtil")
+        ' CreateDirectory does nothing if the folder exists, and emptying it clears files from
+        ' earlier runs.
+        Directory.CreateDirectory(myTempDirectory)
+        FileUtil.EmptyDirectory(myTempDirectory)
+    End Sub
+
+End Class
