@@ -4,7 +4,7 @@ Imports System.IO
 
 <TestFixture()> Public Class FileUtilTest
 
-    Dim tempDir As String = "d:\temp\Tests\FileUtil\"
+    Dim tempDir As String = "/tmp/Tests/FileUtil/"
     Dim testArray As Byte() = {0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10}
     Dim bigTestArray() As Byte
     Dim testFilename As String = tempDir & "TestFile"
@@ -314,7 +314,7 @@ Imports System.IO
     End Sub
 
 
-    <Test()> Public Sub GetParentFolder()
+    <Test(), Platform("Win")> Public Sub GetParentFolder()
         ' Both sides are compared in upper case, so the drive letter's case does not matter. Here
         ' a file at the root gives "d:\" with the separator.
         Assert.AreEqual("d:\".ToUpper, FileUtil.GetParentFolder("d:\filename.txt").ToUpper)

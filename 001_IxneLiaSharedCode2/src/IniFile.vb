@@ -165,7 +165,7 @@ End Class
     Inherits IxneLiaTest
 
     ''' <summary>
-    ''' testIni is Shared, so a filePath set by one test stays in effect for the tests run after it.
+    ''' testIni is Shared; Setup points it back at filename, as GetIniSection and SetIniSection move it.
     ''' </summary>
     Private Shared filename As String = AppDomain.CurrentDomain.BaseDirectory & "\\test.ini"
 
@@ -174,19 +174,20 @@ End Class
 	<SetUp()> Public Sub Setup()
 		' File.Delete does not throw when the file is absent.
 		File.Delete(filename) 'Start with a fresh file for each test
+		testIni.filePath = filename
 		Assert.IsFalse(FileUtil.FileExists(filename))
 		' These paths rely on TestFixtureSetUp having already set the base directories.
 		myTempDir = Me.TemporaryDirectory & "\SharedCode2\IniFile\"
 		testRoot = Me.TestDataDirectory & "\SharedCode2\IniFile\"
 	End Sub
 
-	<Test()> Public Sub testGetNonExistingIniParameterWithDefault()
+	<Test(), Platform("Win")> Public Sub testGetNonExistingIniParameterWithDefault()
 		Assert.AreEqual("def1", testIni.getIniParameter(Nothing, "parameter1", "def1"))
 		Assert.AreEqual("def1", testIni.getIniParameter("section1", Nothing, "def1"))
 		Assert.AreEqual("def1", testIni.getIniParameter("section1", "parameter1", "def1"))
 	End Sub
 
-	<Test()> Public Sub testGetNonExistingIniParameter()
+	<Test(), Platform("Win")> Public Sub testGetNonExistingIniParameter()
 		Assert.IsNull(testIni.getIniParameter(Nothing, "parameter1"))
 		Assert.IsNull(testIni.getIniParameter("section1", Nothing))
 		Assert.IsNull(testIni.getIniParameter("section1", "parameter1"))

@@ -76,14 +76,14 @@ Public Class IxneLiaTest
 	''' stay unset. The Config file is chosen per machine name, so each machine needs its own INI.
 	''' </summary>
 	<TestFixtureSetUp()> Overridable Sub TestFixtureSetUp()
-		Config.setFilename("D:/Data/Cvs/DotNet/TestData/" + System.Environment.MachineName + ".ini")
+		Config.setFilename(AppDomain.CurrentDomain.BaseDirectory + "TestData/" + System.Environment.MachineName + ".ini")
 
-		Me.TestDataDirectory = FileUtil.ScrubFileName("D:/Data/Cvs/DotNet/TestData")
+		Me.TestDataDirectory = FileUtil.ScrubFileName(AppDomain.CurrentDomain.BaseDirectory + "TestData")
 
 		'Local, central and per machine ini file locations for ixnelia tests.
-		TestConstantsIni.filePath = "D:/Data/Cvs/DotNet/TestData/TestConstants.ini"
+		TestConstantsIni.filePath = AppDomain.CurrentDomain.BaseDirectory + "TestData/TestConstants.ini"
 
-		Me.TemporaryDirectory = FileUtil.ScrubFileName("d:/temp/Tests")
+		Me.TemporaryDirectory = FileUtil.ScrubFileName("/tmp/Tests")
 		' Does nothing if the directory already exists.
 		Directory.CreateDirectory(TemporaryDirectory)
 	End Sub

@@ -2,11 +2,11 @@ Imports NUnit.Framework
 Imports System.Net
 
 ''' <summary>
-''' Each test writes proxy.ini into the test base directory, and setUp removes it first.
+''' Each test writes proxy.ini where ProxyUtil reads it, and setUp removes it first.
 ''' </summary>
 <TestFixture()> Public Class ProxyUtilTest
 
-    Dim proxyConfigFilename As String = AppDomain.CurrentDomain.BaseDirectory + "\\proxy.ini"
+    Dim proxyConfigFilename As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + Config.AppPathName + "\\proxy.ini"
 
     <Test()> Public Sub ProxyFileDoesNotExist()
         ' No request is sent; the request only supplies a default proxy to pass in.
@@ -75,6 +75,7 @@ Imports System.Net
     ''' </summary>
     <SetUp()> Public Sub setUp()
         ProxyUtil.ResetProxy()
+        System.IO.Directory.CreateDirectory(FileUtil.GetFilePath(proxyConfigFilename))
 
         System.IO.File.Delete(proxyConfigFilename)
         Assert.IsFalse(System.IO.File.Exists(proxyConfigFilename))

@@ -10,9 +10,8 @@ Public Class WebUtilTest
 
     <Test()> _
     Public Sub GetHTTPPage()
-        ' These tests need network access; GetHTTPHeader also needs a cluster page served on
-        ' localhost.
-        Assert.IsTrue(WebUtil.GetHTTPPage("http://www.ixnelia.com").Length > 0)
+        ' These tests need the distribution server served on localhost.
+        Assert.IsTrue(WebUtil.GetHTTPPage("http://localhost/TestApp.txt").Length > 0)
     End Sub
 
     <Test()> _

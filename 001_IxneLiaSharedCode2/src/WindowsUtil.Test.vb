@@ -5,7 +5,7 @@ Imports System.Runtime.InteropServices
 ''' These tests start and kill real WINWORD processes and stop the print spooler, so they need Word
 ''' installed and rights to control services.
 ''' </summary>
-<TestFixture()> _
+<TestFixture(), Platform("Win")> _
 Public Class WindowsUtilTest
 
     ''' <summary>
