@@ -5,5 +5,9 @@ Namespace My
         Public Sub New()
             MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
         End Sub
+
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.IxneLia.UpdateAgent3.MainForm
+        End Sub
     End Class
 End Namespace
