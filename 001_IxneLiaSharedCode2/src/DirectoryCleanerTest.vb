@@ -89,6 +89,23 @@ Partial Public Class DirectoryCleanerTest
 
     End Sub
 
+    ''' <summary>
+    ''' Whole days count: a file two days and an hour old is as old as two days, and goes.
+    ''' </summary>
+    <Test()> Public Sub purgeFolder_DeletesFilesOfMaxAgeDaysOrOlder()
+        Dim oldFile As String = Path.Combine(Me.myTempDirectory, "old.txt")
+        Dim newFile As String = Path.Combine(Me.myTempDirectory, "new.txt")
+        File.WriteAllText(oldFile, "old")
+        File.WriteAllText(newFile, "new")
+        File.SetLastWriteTime(oldFile, Now.AddDays(-2).AddHours(-1))
+        File.SetLastWriteTime(newFile, Now.AddDays(-2).AddHours(1))
+
+        dClean.purgeFolder(Me.myTempDirectory, 2)
+
+        Assert.IsFalse(File.Exists(oldFile))
+        Assert.IsTrue(File.Exists(newFile))
+    End Sub
+
     <SetUp()> Public Sub SetUp()
         Me.myTempDirectory = Path.Combine(TemporaryDirectory, "DirectoryCleanerTest")
         testDataPath = TestDataDirectory & "\SharedCode2\DirectoryCleaner\"

@@ -325,6 +325,33 @@ Imports System.IO
     End Sub
 
     <Test()> Public Sub testTrimFolderPath()
+        Assert.AreEqual("d:\short", FileUtil.TrimFolderPath("d:\short", 20))
+        ' The last maxlength characters, parent folders included.
+        Assert.AreEqual("...some folder\app", FileUtil.TrimFolderPath("d:\program files\some folder\app", 15))
+        ' A last folder longer than maxlength is kept whole, without its trailing slash.
+        Assert.AreEqual("...\averyveryverylongfolder", FileUtil.TrimFolderPath("d:\a\averyveryverylongfolder\", 10))
+    End Sub
+
+    <Test()> Public Sub GetFilesInFolder()
+        Dim folder As String = Path.Combine(tempDir, "GetFilesInFolder")
+        Dim subFile As String = Path.Combine(folder, "sub/a.txt")
+        Dim rootFile As String = Path.Combine(folder, "root.txt")
+        Directory.CreateDirectory(Path.Combine(folder, "sub"))
+        FileUtil.WriteFile(subFile, testArray)
+        FileUtil.WriteFile(rootFile, testArray)
+
+        CollectionAssert.AreEqual(New String() {subFile}, FileUtil.GetFilesInFolder(folder, Nothing, False))
+        Dim seen As New Hashtable
+        CollectionAssert.AreEqual(New String() {subFile, rootFile}, FileUtil.GetFilesInFolder(folder, seen, True))
+        ' Paths already in the table are left out.
+        Assert.AreEqual(0, FileUtil.GetFilesInFolder(folder, seen, True).Count)
+        Assert.AreEqual(0, FileUtil.GetFilesInFolder(Path.Combine(folder, "missing"), Nothing, True).Count)
+    End Sub
+
+    <Test()> Public Sub FormatFileSize()
+        Assert.AreEqual("1 KB", FileUtil.FormatFileSize(500))
+        Assert.AreEqual("2 KB", FileUtil.FormatFileSize(2048))
+        Assert.AreEqual("5,120 KB", FileUtil.FormatFileSize(5 * 1024 * 1024))
     End Sub
 
     Private Function areArraysTheSame(ByVal bytes1() As Byte, ByVal bytes2() As Byte) As Boolean

@@ -32,6 +32,28 @@ Imports NUnit.Framework
         Assert.AreEqual(TextUtil.N2B("asdf"), "asdf")
     End Sub
 
+    <Test()> Public Sub FitTextToLabel()
+        Dim label As New Windows.Forms.Label
+        label.Width = 100
+        Dim room As Integer = label.Width - CInt(TextUtil.GetTextSize("...", label).Width)
+        Dim text As String = New String("W"c, 50)
+        Dim fitted As String = TextUtil.FitTextToLabel(text, label)
+        StringAssert.EndsWith("...", fitted)
+        ' Cut one character at a time until it fits, and no further.
+        Dim kept As Integer = fitted.Length - 3
+        Assert.LessOrEqual(TextUtil.GetTextSize(text.Substring(0, kept), label).Width, room)
+        Assert.Greater(TextUtil.GetTextSize(text.Substring(0, kept + 1), label).Width, room)
+        Assert.AreEqual("W", TextUtil.FitTextToLabel("W", label))
+    End Sub
+
+    <Test()> Public Sub DateToStringUSReadBackByStringToDate()
+        Dim theDate As New Date(2026, 3, 7, 14, 5, 9)
+        Assert.AreEqual("3/7/2026 14:05:09", TextUtil.DateToStringUS(theDate))
+        Assert.AreEqual(theDate, TextUtil.StringToDate(TextUtil.DateToStringUS(theDate)))
+        Assert.AreEqual(New Date(2026, 3, 7), TextUtil.StringToDate("3/7/2026"))
+        Assert.AreEqual(Date.MinValue, TextUtil.StringToDate("no date"))
+    End Sub
+
     <Test()> Public Sub testRemoveLastChar()
         ' An empty string does not end with the backslash, so it is returned unchanged.
         Assert.AreEqual(TextUtil.RemoveLastChar("", "\"), "")

@@ -2,6 +2,7 @@ Imports NUnit.Framework
 
 <TestFixture()> _
 Public Class UpdateAgentUtilTest
+    Inherits IxneLiaTest
 
     Private applicationListFile As Byte()
     Private touchTypeVersionFile As Byte()
@@ -74,6 +75,62 @@ Public Class UpdateAgentUtilTest
 
     End Sub
 
+
+    <Test()> _
+    Public Sub registerApplication_WritesVersionInfo()
+        UpdateAgentUtil.VersionInfoPath = IO.Path.Combine(TemporaryDirectory, "UpdateAgentUtil")
+        Dim copy As New UpdateAgentUtil.PostAction
+        copy.FromDir = "from"
+        copy.ToDir = "to"
+        Dim copyList As New List(Of UpdateAgentUtil.PostAction)
+        copyList.Add(copy)
+        UpdateAgentUtil.registerApplication("RegisterTest", "1.2.3", "/opt/RegisterTest", "RegisterService", copyList)
+
+        Dim installed As UpdateAgentUtil.Package = UpdateAgentUtil.getInstalledPackage("RegisterTest")
+        Assert.AreEqual("RegisterTest", installed.Name)
+        Assert.AreEqual("1.2.3", installed.Vesion)
+        Assert.AreEqual("/opt/RegisterTest", installed.Path)
+        Dim xml As New Xml.XmlDocument
+        xml.Load(IO.Path.Combine(UpdateAgentUtil.VersionInfoPath, "RegisterTest.xml"))
+        Assert.AreEqual("to", xml.SelectSingleNode("//CopyList/Item1/@ToDir").Value)
+
+        UpdateAgentUtil.UpdateVersion("RegisterTest", "1.2.4")
+        Assert.AreEqual("1.2.4", UpdateAgentUtil.getInstalledPackage("RegisterTest").Vesion)
+
+        ' Without a path nothing is written, and the package read back has no Name.
+        UpdateAgentUtil.registerApplication("NoPath", "1.0.0", "", "", copyList)
+        Assert.IsNull(UpdateAgentUtil.getInstalledPackage("NoPath").Name)
+    End Sub
+
+    <Test()> _
+    Public Sub registerApplication_RecordsVersionAndDirectory()
+        UpdateAgentUtil.registerApplication("RegistryTest", "2.0.1")
+        Assert.AreEqual("2.0.1", UpdateAgentUtil.getInstallationVersion("RegistryTest"))
+        Assert.AreEqual(FileUtil.GetFilePath(GetType(UpdateAgentUtil).Assembly.Location), UpdateAgentUtil.getInstallationDirectory("RegistryTest"))
+    End Sub
+
+    ''' <summary>
+    ''' The stand-in distribution server on localhost serves TestApp.txt, listing 1.0.0 and 1.0.2.
+    ''' </summary>
+    <Test()> _
+    Public Sub isPatchAvailable()
+        Assert.IsTrue(UpdateAgentUtil.isPatchAvailable("TestApp", "1.0.1", "http://localhost/"))
+        Assert.IsFalse(UpdateAgentUtil.isPatchAvailable("TestApp", "1.0.2", "http://localhost/"))
+    End Sub
+
+    <Test()> _
+    Public Sub getFile()
+        Dim served As String = IO.Path.Combine(TestDataDirectory, "DistributionServer/TestApp-1.0.2.zip")
+        Assert.AreEqual(IO.File.ReadAllBytes(served), UpdateAgentUtil.getFile("TestApp-1.0.2.zip", "http://localhost/"))
+    End Sub
+
+    <Test()> _
+    Public Sub getFile_Refused()
+        Assert.Throws(Of Net.WebException)(Sub() UpdateAgentUtil.getFile("Missing.zip", "http://localhost/"))
+        ' A response without the "valid" header is refused.
+        Dim ex As Exception = Assert.Throws(Of Exception)(Sub() FileUtil.GetFileFromWeb("http://localhost/TestApp.txt"))
+        StringAssert.StartsWith("Unable to retrieve file", ex.Message)
+    End Sub
 
     <SetUp()> _
     Public Sub setUp()

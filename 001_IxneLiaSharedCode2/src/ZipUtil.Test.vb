@@ -33,6 +33,20 @@ Public Class ZipUtilTest
 
     End Sub
 
+    <Test()> _
+    Public Sub Compress()
+        Dim bytes As Byte() = System.Text.Encoding.ASCII.GetBytes(New String("z"c, 1000))
+        Dim input As Stream = New ICSharpCode.SharpZipLib.GZip.GZipInputStream(New MemoryStream(ZipUtil.compress(bytes)))
+        Assert.AreEqual(bytes, StreamUtil.streamToByteArray(input))
+    End Sub
+
+    <Test()> _
+    Public Sub GetZipEntryFromFile()
+        Dim zipFilename As String = Path.Combine(myTestDirectory, "zipTest.zip")
+        Assert.AreEqual(System.Text.Encoding.ASCII.GetBytes("two" & vbLf), ZipUtil.getZipEntry(zipFilename, "2.txt"))
+        Assert.IsNull(ZipUtil.getZipEntry(zipFilename, "missing.txt"))
+    End Sub
+
     <SetUp()> _
     Public Sub SetUp()
         myTestDirectory = Path.Combine(TestDataDirectory, "SharedCode2\ZipUtil")
