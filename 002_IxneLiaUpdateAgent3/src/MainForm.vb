@@ -8,6 +8,7 @@ Public Class MainForm
 
     Private Sub MainForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         If Not FileUtil.FolderExists(UpdateAgentUtil.VersionInfoPath) Then Exit Sub
+        Dim serverURI As String = Config.getSetting("UpdateAgent", "ServerURI")
         For Each xmlFile As String In Directory.GetFiles(UpdateAgentUtil.VersionInfoPath, "*.xml")
             Dim installed As UpdateAgentUtil.Package = UpdateAgentUtil.getInstalledPackage(Path.GetFileNameWithoutExtension(xmlFile))
             If installed.Name IsNot Nothing Then
@@ -15,7 +16,7 @@ Public Class MainForm
                 app.AppName = installed.Name
                 app.AppVersion = installed.Vesion
                 Try
-                    app.PatchAvailable = UpdateAgentUtil.isPatchAvailable(app.AppName, app.AppVersion, Config.getSetting("UpdateAgent", "ServerURI"))
+                    app.PatchAvailable = UpdateAgentUtil.isPatchAvailable(app.AppName, app.AppVersion, serverURI)
                 Catch ex As Exception
                     Log.logEvent("Unable to check for a patch of " & app.AppName & ": " & ex.Message)
                 End Try
