@@ -16,14 +16,14 @@ Public Class IniFile
     '-=[Load Win32 API calls]=-
 	'# defines all DLL to be loaded
     Private Declare Ansi Function GetPrivateProfileString Lib "KERNEL32.DLL" Alias "GetPrivateProfileStringA" _
-    (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As StringBuilder, _
-     ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    (<MarshalAs(UnmanagedType.LPStr)> ByVal lpAppName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpDefault As String, ByVal lpReturnedString As StringBuilder, _
+     ByVal nSize As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
 
     ''' <summary>
     ''' Declared Ansi, so strings are marshalled in the system ANSI code page in both directions.
     ''' </summary>
     Private Declare Ansi Function WritePrivateProfileString Lib "KERNEL32.DLL" Alias "WritePrivateProfileStringA" _
-    (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Boolean
+    (<MarshalAs(UnmanagedType.LPStr)> ByVal lpAppName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As Boolean
 
     ''' <summary>
     ''' Fills the buffer with key=value strings, each ended by a zero byte, plus one extra zero at
@@ -31,8 +31,8 @@ Public Class IniFile
     ''' </summary>
     Private Declare Function GetPrivateProfileSection Lib "KERNEL32.DLL" _
             Alias "GetPrivateProfileSectionA" _
-            (ByVal lpAppName As String, ByVal lpReturnedString() As Byte, _
-             ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+            (<MarshalAs(UnmanagedType.LPStr)> ByVal lpAppName As String, ByVal lpReturnedString() As Byte, _
+             ByVal nSize As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
 
     'Set an entire INI Section at once
     'A Hashtable is passed containing KEY, and VALUE pairs.
@@ -181,13 +181,13 @@ End Class
 		testRoot = Me.TestDataDirectory & "\SharedCode2\IniFile\"
 	End Sub
 
-	<Test(), Platform("Win")> Public Sub testGetNonExistingIniParameterWithDefault()
+	<Test()> Public Sub testGetNonExistingIniParameterWithDefault()
 		Assert.AreEqual("def1", testIni.getIniParameter(Nothing, "parameter1", "def1"))
 		Assert.AreEqual("def1", testIni.getIniParameter("section1", Nothing, "def1"))
 		Assert.AreEqual("def1", testIni.getIniParameter("section1", "parameter1", "def1"))
 	End Sub
 
-	<Test(), Platform("Win")> Public Sub testGetNonExistingIniParameter()
+	<Test()> Public Sub testGetNonExistingIniParameter()
 		Assert.IsNull(testIni.getIniParameter(Nothing, "parameter1"))
 		Assert.IsNull(testIni.getIniParameter("section1", Nothing))
 		Assert.IsNull(testIni.getIniParameter("section1", "parameter1"))
