@@ -70,7 +70,8 @@ Public Class DirectoryCleaner
     End Sub
 
     Private Sub watchFolder()
-        Do While _directoryCleanerRunning
+        ' A thread replaced by a later start ends too, so only one purges at a time.
+        Do While _directoryCleanerRunning And System.Threading.Thread.CurrentThread Is _directoryCleanerThread
             purgeFolder(_directory, _maxAgeDays)
             System.Threading.Thread.Sleep(10000)
         Loop

@@ -80,7 +80,7 @@ Public Class FileUtil
         Dim fs As FileStream = Nothing
         Dim hash As Byte()
         Try
-            fs = New FileStream(filename, FileMode.Open)
+            fs = New FileStream(filename, FileMode.Open, FileAccess.Read)
             hash = algorithm.ComputeHash(fs)
         Finally
             Try
@@ -105,9 +105,12 @@ Public Class FileUtil
         Dim inputStream As FileStream = File.OpenRead(filename)
         Dim reader As New BinaryReader(inputStream)
         Dim bytes() As Byte
-        bytes = reader.ReadBytes(inputStream.Length)
-        reader.Close()
-        inputStream.Close()
+        Try
+            bytes = reader.ReadBytes(inputStream.Length)
+        Finally
+            reader.Close()
+            inputStream.Close()
+        End Try
         Return bytes
     End Function
 
@@ -157,21 +160,26 @@ Public Class FileUtil
 
     Public Shared Function RemoveExtension(ByVal fileName As String) As String
         If fileName = "" Then Return ""
+        If fileName.LastIndexOf(".") <= fileName.LastIndexOf("\") Then Return fileName
         Return fileName.Substring(0, fileName.LastIndexOf("."))
     End Function
 
     Public Shared Function GetExtension(ByVal filepath As String) As String
         If filepath = Nothing Then Return ""
+        If filepath.LastIndexOf(".") <= filepath.LastIndexOf("\") Then Return ""
         Return filepath.Substring(filepath.LastIndexOf("."))
     End Function
 
 
     Public Shared Function ScrubFileName(ByVal documentFileName As String) As String
         Dim result As String = documentFileName
+        ' A network share keeps its leading double backslash.
+        Dim sharePrefix As String = ""
+        If result.StartsWith("\\") Or result.StartsWith("//") Then sharePrefix = "\"
         result = result.Replace("//", "\")
         result = result.Replace("\\", "\")
         result = result.Replace("/", "\")
-        Return result
+        Return sharePrefix & result
     End Function
 
     Public Shared Function GetFileName(ByVal PathFileName As String) As String
@@ -257,6 +265,7 @@ Public Class FileUtil
     Public Shared Function GetFileDate(ByVal Name As String) As DateTime
         Try
             Dim TheFileInfo As New FileInfo(Name)
+            If Not TheFileInfo.Exists Then Return Now
             Return TheFileInfo.CreationTime
         Catch fileEx As FileNotFoundException
             Return Now
@@ -315,9 +324,13 @@ Public Class FileUtil
             TheWebRequest.Proxy = aWebProxy
         End If
         Dim TheWebResponse As WebResponse = TheWebRequest.GetResponse()
-        Dim TheInputStream As System.IO.Stream = TheWebResponse.GetResponseStream()
-        If TheWebResponse.Headers.Get("valid") Is Nothing Then Throw New Exception("Unable to retrieve file: " & filename)
-        Return StreamUtil.streamToByteArray(TheInputStream)
+        Try
+            Dim TheInputStream As System.IO.Stream = TheWebResponse.GetResponseStream()
+            If TheWebResponse.Headers.Get("valid") Is Nothing Then Throw New Exception("Unable to retrieve file: " & filename)
+            Return StreamUtil.streamToByteArray(TheInputStream)
+        Finally
+            TheWebResponse.Close()
+        End Try
     End Function
 
     Public Shared Sub setAccessControlToFolderorFile(ByVal filePath As String)
@@ -326,10 +339,10 @@ Public Class FileUtil
             'current security settings.
             Dim dSecurity As System.Security.AccessControl.DirectorySecurity = System.IO.Directory.GetAccessControl(filePath)
 
-            Log.logEvent("Set Full access control to folder Common AppData\IxneLia")
+            Log.logEvent("Set Modify access for local users to folder Common AppData\IxneLia")
             ' Add the FileSystemAccessRule to the security settings.
-            Dim account As System.Security.Principal.NTAccount = New System.Security.Principal.NTAccount("everyone")
-            Dim rule As System.Security.AccessControl.FileSystemAccessRule = New System.Security.AccessControl.FileSystemAccessRule(account, System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow)
+            Dim account As System.Security.Principal.SecurityIdentifier = New System.Security.Principal.SecurityIdentifier(System.Security.Principal.WellKnownSidType.BuiltinUsersSid, Nothing)
+            Dim rule As System.Security.AccessControl.FileSystemAccessRule = New System.Security.AccessControl.FileSystemAccessRule(account, System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow)
             dSecurity.AddAccessRule(rule)
 
             ' Set the new access settings.

@@ -104,10 +104,9 @@ Imports System.IO
     End Sub
 
     ''' <summary>
-    ''' The copy is held open with read sharing while both hashes are taken. The test passes only if
-    ''' an IOException escapes.
+    ''' The copy is held open for reading, with read sharing, while both hashes are taken.
     ''' </summary>
-    <Test(), ExpectedException(GetType(IO.IOException))> Public Sub GetFileHash_FileReadOnly()
+    <Test()> Public Sub GetFileHash_FileReadOnly()
 
         ' setUp empties tempDir before each test, so this copy does not survive into the next
         ' test's File.Copy.
@@ -238,10 +237,10 @@ Imports System.IO
 
             Assert.IsTrue(FileUtil.IsLocked(testFilename))
 
-        Catch e As Exception
-            Assert.Fail("Cannot determine is file is locked: " & testFilename)
+        Catch e As Exception When Not TypeOf e Is AssertionException
+            Assert.Fail("Cannot determine is file is locked: " & testFilename & ": " & e.Message)
         Finally
-            fs.Close()
+            If fs IsNot Nothing Then fs.Close()
             ' Once the handle is closed, the file must read as unlocked again.
             Assert.IsFalse(FileUtil.IsLocked(testFilename))
         End Try
@@ -281,6 +280,9 @@ Imports System.IO
         Assert.AreEqual(FileUtil.RemoveExtension("filename.txt"), "filename")
         Assert.AreEqual(FileUtil.RemoveExtension("d:\filename.txt"), "d:\filename")
         Assert.AreEqual(FileUtil.RemoveExtension("d:\program files\filename.txt"), "d:\program files\filename")
+        ' Without a dot in the file name there is nothing to remove.
+        Assert.AreEqual(FileUtil.RemoveExtension("filename"), "filename")
+        Assert.AreEqual(FileUtil.RemoveExtension("d:\my.folder\filename"), "d:\my.folder\filename")
     End Sub
 
     <Test()> Public Sub GetExtension()
@@ -291,6 +293,8 @@ Imports System.IO
         Assert.AreEqual(FileUtil.GetExtension("filename."), ".")
         Assert.AreEqual(FileUtil.GetExtension("d:\filename.txt"), ".txt")
         Assert.AreEqual(FileUtil.GetExtension("d:\program files\filename.txt"), ".txt")
+        Assert.AreEqual(FileUtil.GetExtension("d:\program files\filename"), "")
+        Assert.AreEqual(FileUtil.GetExtension("d:\my.folder\filename"), "")
     End Sub
 
 
@@ -311,6 +315,8 @@ Imports System.IO
         Assert.AreEqual(FileUtil.GetFilePath("d:\program files\filename.txt"), "d:\program files")
         ' A path rooted without a drive yields an empty folder part.
         Assert.AreEqual(FileUtil.GetFilePath("\filename.txt"), "")
+        ' A network share keeps its leading double backslash.
+        Assert.AreEqual(FileUtil.GetFilePath("\\server\share\filename.txt"), "\\server\share")
     End Sub
 
 
@@ -358,9 +364,9 @@ Imports System.IO
         Dim result As Boolean = True
         Dim i As Integer
 
-        ' A length mismatch makes the result False. The loop still runs over bytes1's length.
+        ' A length mismatch makes the result False.
         If bytes1.Length <> bytes2.Length Then
-            result = False
+            Return False
         End If
 
         For i = 0 To bytes1.Length - 1

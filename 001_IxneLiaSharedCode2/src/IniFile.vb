@@ -66,18 +66,21 @@ Public Class IniFile
             Dim myStr As New StringBuilder
             Dim Key As String
             Dim Value As String
-            For I = 0 To ret - 1
-                If Not b(I) = 0 Then
-                    ' Each byte becomes the character with the same code, 0 to 255.
-                    myStr.Append(ChrW(b(I)))
+            ' The bytes are decoded in the system ANSI code page, as the Ansi declares above do.
+            Dim chars As String = Encoding.Default.GetString(b, 0, ret)
+            For I = 0 To chars.Length - 1
+                If Not chars(I) = ChrW(0) Then
+                    myStr.Append(chars(I))
                 Else
                     If myStr.Length > 0 Then
                         ' Splits at the first "=", so a value may contain "=": "a=b=c" gives key
-                        ' "a" and value "b=c".
-                        Key = myStr.ToString().Substring(0, myStr.ToString.IndexOf("="))
-                        Value = myStr.ToString().Substring(myStr.ToString.IndexOf("=") + 1)
-                        ' Hashtable.Add throws if the same key appears twice in the section.
-                        HT.Add(Key, Value)
+                        ' "a" and value "b=c". A line without "=" is skipped.
+                        If myStr.ToString.IndexOf("=") >= 0 Then
+                            Key = myStr.ToString().Substring(0, myStr.ToString.IndexOf("="))
+                            Value = myStr.ToString().Substring(myStr.ToString.IndexOf("=") + 1)
+                            ' Hashtable.Add throws if the same key appears twice in the section.
+                            HT.Add(Key, Value)
+                        End If
                         myStr = New StringBuilder
                     End If
                 End If

@@ -77,80 +77,84 @@ Public Class LogFile
     ''' new log, then the archive is deleted. On failure the archive is moved back if no log exists.
     ''' </summary>
     Public Sub Clean()
-        Dim currentSize As Integer
-        Try
-            currentSize = FileUtil.GetFileSize(_fileLoc)
-            If currentSize < _minSize Then Exit Sub
-        Catch ex As Exception
-            ShowError("Unable to determine the size of the current log file. " + ex.Message + vbCrLf + "Log file was not cleaned.")
-            Exit Sub
-        End Try
-
-        Try
-            'Get rid of the old archived file
-            If FileUtil.FileExists(_fileLoc + ".archive") Then File.Delete(_fileLoc + ".archive")
-
-            'Move the log file to the .archive file
-            File.Move(_fileLoc, _fileLoc + ".archive")
-        Catch ex As Exception
-            ShowError("Unable to archive of the current log file. " + ex.Message + vbCrLf + "Log file was not cleaned.")
-        End Try
-
-        'Get the last x bytes from the archive file.
-        Dim bytes() As Byte
-        Dim read As FileStream = Nothing
-        Dim binRead As BinaryReader = Nothing
-        Try
-            read = New FileStream(_fileLoc + ".archive", FileMode.Open)
-            ' The cut is by bytes: for a 5,000,000-byte file, reading starts at 4,970,000. The
-            ' first kept line may start part-way.
-            read.Seek(currentSize - _minSize, SeekOrigin.Begin)
-            binRead = New BinaryReader(read)
-            bytes = binRead.ReadBytes(_minSize)
-        Catch ex As Exception
+        ' Takes the instance lock, as logEvent does, so no entry is written while the log is moved.
+        SyncLock _lockObject
+            Dim currentSize As Integer
             Try
-                ' Restores the archive as the log only when nothing exists at the log path.
-                If FileUtil.FileExists(_fileLoc + ".archive") And Not FileUtil.FileExists(_fileLoc) Then
-                    File.Move(_fileLoc + ".archive", _fileLoc)
-                End If
-            Catch ex2 As Exception
-                ShowError("Unable to recover archived log file. The archived log file might have been lost. " + ex.Message + vbCrLf + vbCrLf + "This will not affect your use of TouchType. A new log file will be created for you.")
+                currentSize = FileUtil.GetFileSize(_fileLoc)
+                If currentSize < _minSize Then Exit Sub
+            Catch ex As Exception
+                ShowError("Unable to determine the size of the current log file. " + ex.Message + vbCrLf + "Log file was not cleaned.")
                 Exit Sub
             End Try
-            ShowError("Error while archiving log file. " + ex.Message + vbCrLf + "The log file was not modified.")
-            Exit Sub
-        Finally
-            If read IsNot Nothing Then read.Close()
-            If binRead IsNot Nothing Then binRead.Close()
-        End Try
 
-        'Write the bytes into the new log file.
-        Dim write As FileStream = Nothing
-        Dim binWrite As BinaryWriter = Nothing
-        Try
-            ' FileMode.Create starts the new log empty.
-            write = New FileStream(_fileLoc, FileMode.Create, FileAccess.Write)
-            binWrite = New BinaryWriter(write)
-            binWrite.Seek(0, SeekOrigin.Begin)
-            binWrite.Write(bytes)
-
-            'Delete the archive file, since our data is now safe.
-            If FileUtil.FileExists(_fileLoc + ".archive") Then File.Delete(_fileLoc + ".archive")
-        Catch ex As Exception
             Try
-                If FileUtil.FileExists(_fileLoc + ".archive") And Not FileUtil.FileExists(_fileLoc) Then
-                    File.Move(_fileLoc + ".archive", _fileLoc)
-                End If
-            Catch ex2 As Exception
-                ShowError("Unable to recover archived log file. The archived log file might have been lost. " + ex.Message + vbCrLf + vbCrLf + "This will not affect your use of TouchType. A new log file will be created for you.")
+                'Get rid of the old archived file
+                If FileUtil.FileExists(_fileLoc + ".archive") Then File.Delete(_fileLoc + ".archive")
+
+                'Move the log file to the .archive file
+                File.Move(_fileLoc, _fileLoc + ".archive")
+            Catch ex As Exception
+                ShowError("Unable to archive of the current log file. " + ex.Message + vbCrLf + "Log file was not cleaned.")
                 Exit Sub
             End Try
-            ShowError("Unable to save the last few entries of the archived log file into the new log file. " + ex.Message + vbCrLf + vbCrLf + "This will not affect your use of TouchType.")
-            Exit Sub
-        Finally
-            If write IsNot Nothing Then write.Close()
-            If binWrite IsNot Nothing Then binWrite.Close()
-        End Try
+
+            'Get the last x bytes from the archive file.
+            Dim bytes() As Byte
+            Dim read As FileStream = Nothing
+            Dim binRead As BinaryReader = Nothing
+            Try
+                read = New FileStream(_fileLoc + ".archive", FileMode.Open)
+                ' The cut is by bytes: for a 5,000,000-byte file, reading starts at 4,970,000. The
+                ' first kept line may start part-way.
+                read.Seek(currentSize - _minSize, SeekOrigin.Begin)
+                binRead = New BinaryReader(read)
+                bytes = binRead.ReadBytes(_minSize)
+            Catch ex As Exception
+                Try
+                    ' Restores the archive as the log only when nothing exists at the log path.
+                    If FileUtil.FileExists(_fileLoc + ".archive") And Not FileUtil.FileExists(_fileLoc) Then
+                        File.Move(_fileLoc + ".archive", _fileLoc)
+                    End If
+                Catch ex2 As Exception
+                    ShowError("Unable to recover archived log file. The archived log file might have been lost. " + ex.Message + vbCrLf + vbCrLf + "This will not affect your use of TouchType. A new log file will be created for you.")
+                    Exit Sub
+                End Try
+                ShowError("Error while archiving log file. " + ex.Message + vbCrLf + "The log file was not modified.")
+                Exit Sub
+            Finally
+                If read IsNot Nothing Then read.Close()
+                If binRead IsNot Nothing Then binRead.Close()
+            End Try
+
+            'Write the bytes into the new log file.
+            Dim write As FileStream = Nothing
+            Dim binWrite As BinaryWriter = Nothing
+            Try
+                ' FileMode.Create starts the new log empty.
+                write = New FileStream(_fileLoc, FileMode.Create, FileAccess.Write)
+                binWrite = New BinaryWriter(write)
+                binWrite.Seek(0, SeekOrigin.Begin)
+                binWrite.Write(bytes)
+
+                'Delete the archive file, since our data is now safe.
+                If FileUtil.FileExists(_fileLoc + ".archive") Then File.Delete(_fileLoc + ".archive")
+            Catch ex As Exception
+                Try
+                    If FileUtil.FileExists(_fileLoc + ".archive") And Not FileUtil.FileExists(_fileLoc) Then
+                        File.Move(_fileLoc + ".archive", _fileLoc)
+                    End If
+                Catch ex2 As Exception
+                    ShowError("Unable to recover archived log file. The archived log file might have been lost. " + ex.Message + vbCrLf + vbCrLf + "This will not affect your use of TouchType. A new log file will be created for you.")
+                    Exit Sub
+                End Try
+                ShowError("Unable to save the last few entries of the archived log file into the new log file. " + ex.Message + vbCrLf + vbCrLf + "This will not affect your use of TouchType.")
+                Exit Sub
+            Finally
+                If write IsNot Nothing Then write.Close()
+                If binWrite IsNot Nothing Then binWrite.Close()
+            End Try
+        End SyncLock
     End Sub
 
 

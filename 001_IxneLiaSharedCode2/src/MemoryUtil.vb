@@ -4,8 +4,8 @@ Imports System.Diagnostics
 Public Class MemoryUtil
     ' save memory feature - not tested'
     Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (ByVal hProcess As IntPtr, _
-    ByVal dwMinimumWorkingSetSize As Integer, _
-    ByVal dwMaximumWorkingSetSize As Integer) _
+    ByVal dwMinimumWorkingSetSize As IntPtr, _
+    ByVal dwMaximumWorkingSetSize As IntPtr) _
     As Integer
 
     ''' <summary>
@@ -13,6 +13,6 @@ Public Class MemoryUtil
     ''' means success.
     ''' </summary>
     Public Shared Function SaveMemory() As Integer
-        SaveMemory = SetProcessWorkingSetSize(Process.GetCurrentProcess.Handle, -1, -1)
+        SaveMemory = SetProcessWorkingSetSize(Process.GetCurrentProcess.Handle, New IntPtr(-1), New IntPtr(-1))
     End Function
 End Class

@@ -40,6 +40,7 @@ Public Class RegistryUtil
         End If
 
         rkey.DeleteValue(name)
+        rkey.Close()
         Return True
     End Function
 
@@ -63,10 +64,10 @@ Public Class RegistryUtil
 
             Select Case location
                 Case AccessType.LocalMachine
-                    Registry.LocalMachine.CreateSubKey(key)
+                    Registry.LocalMachine.CreateSubKey(key).Close()
                     rkey = Registry.LocalMachine.OpenSubKey(key, True)
                 Case AccessType.CurrentUser
-                    Registry.CurrentUser.CreateSubKey(key)
+                    Registry.CurrentUser.CreateSubKey(key).Close()
                     rkey = Registry.CurrentUser.OpenSubKey(key, True)
             End Select
         End If
@@ -78,6 +79,7 @@ Public Class RegistryUtil
         Else
             rkey.SetValue(name, value.ToString)
         End If
+        rkey.Close()
 
     End Sub
 
@@ -96,9 +98,9 @@ Public Class RegistryUtil
 
         Select Case type
             Case AccessType.LocalMachine
-                rkey = Registry.LocalMachine.OpenSubKey(key, True)
+                rkey = Registry.LocalMachine.OpenSubKey(key)
             Case AccessType.CurrentUser
-                rkey = Registry.CurrentUser.OpenSubKey(key, True)
+                rkey = Registry.CurrentUser.OpenSubKey(key)
         End Select
 
         If rkey Is Nothing Then
@@ -107,6 +109,7 @@ Public Class RegistryUtil
 
         ' CType converts through the VB runtime, so a DWORD value comes back as its decimal text.
         rvalue = CType(rkey.GetValue(name), String)
+        rkey.Close()
         If rvalue Is Nothing Then
             Return TextUtil.NothingToBlank(defaultValue)
         End If

@@ -33,9 +33,11 @@ Public Class TextUtil
         While htmlText.IndexOf("<!--") <> -1
 
             start = htmlText.IndexOf("<!--")
-            eend = htmlText.IndexOf("-->")
+            eend = htmlText.IndexOf("-->", start)
+            ' An unterminated comment is left in the text.
+            If eend = -1 Then Exit While
 
-            ' Each pass cuts from the first "<!--" to the first "-->", e.g. "a<!--x-->b" becomes
+            ' Each pass cuts from the first "<!--" to the "-->" after it, e.g. "a<!--x-->b" becomes
             ' "ab"; Replace drops every copy of that comment at once.
             htmlText = htmlText.Replace(htmlText.Substring(start, eend - start + 3), "")
 
@@ -82,6 +84,7 @@ Public Class TextUtil
 
         gomputer = theLabel.CreateGraphics()
         sizef = gomputer.MeasureString(text, theLabel.Font)
+        gomputer.Dispose()
         Return sizef
 
     End Function
@@ -177,7 +180,8 @@ Public Class TextUtil
                     minute = splitTimeParts(1)
                 End If
                 If splitTimeParts.Length > 2 Then
-                    second = splitTimeParts(2)
+                    ' Fractional seconds are dropped, so 59.5 stays second 59.
+                    second = splitTimeParts(2).Split("."c)(0)
                 End If
 
             End If

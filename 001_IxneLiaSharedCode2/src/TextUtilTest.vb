@@ -52,6 +52,8 @@ Imports NUnit.Framework
         Assert.AreEqual(theDate, TextUtil.StringToDate(TextUtil.DateToStringUS(theDate)))
         Assert.AreEqual(New Date(2026, 3, 7), TextUtil.StringToDate("3/7/2026"))
         Assert.AreEqual(Date.MinValue, TextUtil.StringToDate("no date"))
+        ' Fractional seconds are dropped: 59.5 is read back as second 59.
+        Assert.AreEqual(New Date(2026, 3, 7, 14, 5, 59), TextUtil.StringToDate(TextUtil.DateToStringUS(New Date(2026, 3, 7, 14, 5, 59, 500))))
     End Sub
 
     <Test()> Public Sub testRemoveLastChar()

@@ -246,8 +246,8 @@ Public Class UpdateAgentUtil
             Dim xDoc As New XmlDocument
             Dim xmlFile As String = Path.Combine(VersionInfoPath, packageName & ".xml")
 
-            ' Load throws if the file is missing; every failure here is only logged, so the caller
-            ' cannot tell the version was not changed.
+            ' Load throws if the file is missing; every failure here is logged, then passed on to
+            ' the caller.
             xDoc.Load(xmlFile)
             Log.logEvent("Updating version information...! Patch version is " & patchversion & ".")
             ' Modify the xml file(patchversion) of the specified Package in the "VersionInfoPath"(e.g:C:\ProgramData\IxneLia\ApplicationVersion) folder
@@ -265,6 +265,7 @@ Public Class UpdateAgentUtil
             End Using
         Catch ex As Exception
             Log.logEvent("Error Occured while updating the Version at: " & packageName & " :- " & ex.Message)
+            Throw
         End Try
 
     End Sub

@@ -24,9 +24,9 @@ Public Class WebUtil
             hwReq.Proxy = ProxyUtil.SetProxy(hwReq.Proxy)
 
             hwRes = hwReq.GetResponse
-            ' The body is decoded as ASCII whatever charset the server sends; other bytes become
-            ' '?'.
-            reader = New StreamReader(hwRes.GetResponseStream, ASCIIEncoding.ASCII)
+            ' The body is decoded as UTF-8, which reads ASCII unchanged, whatever charset the
+            ' server sends.
+            reader = New StreamReader(hwRes.GetResponseStream, Encoding.UTF8)
             Return reader.ReadToEnd
         Catch webex As System.Net.WebException
             ' Only WebException is wrapped; the message gains the URL and the original is kept as
@@ -44,6 +44,7 @@ Public Class WebUtil
         If position > 0 Then
             If URL.Substring(position, 1) = "/" Then
                 position = URL.IndexOf("/", position + 2)
+                If position < 0 Then Return URL
             End If
             Return URL.Substring(0, position)
         Else

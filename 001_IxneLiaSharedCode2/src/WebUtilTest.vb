@@ -6,6 +6,8 @@ Public Class WebUtilTest
     <Test()> _
     Public Sub ExtractServerFromURL()
         Assert.AreEqual(WebUtil.ExtractServerFromURL("https://webservice1.ixnelia.com/transcription-1.2/hello"), "https://webservice1.ixnelia.com")
+        ' With no path after the host, the whole URL is the server.
+        Assert.AreEqual(WebUtil.ExtractServerFromURL("https://webservice1.ixnelia.com"), "https://webservice1.ixnelia.com")
     End Sub
 
     <Test()> _

@@ -59,7 +59,7 @@ Public Class WindowsUtilTest
         Try
             WindowsUtil.getPrinterNames()
             Assert.Fail("An exception should have been thrown")
-        Catch ex As Exception
+        Catch ex As Exception When Not TypeOf ex Is AssertionException
 
         Finally
             ' The spooler is restarted whatever happened, so later tests find it running; teardown

@@ -5,7 +5,7 @@ Imports System.Diagnostics
 
 Public Class WindowsUtil
 
-    Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As Int32, ByVal dwMaximumWorkingSetSize As Int32) As Int32
+    Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As IntPtr, ByVal dwMaximumWorkingSetSize As IntPtr) As Int32
 
     ''' <summary>
     ''' Milliseconds killProcess waits for exit; as a Short it cannot exceed 32767.
@@ -33,6 +33,7 @@ Public Class WindowsUtil
         Else
             Log.logEvent("Cannot start " & serviceName & ", it is not stopped: " & svcController.Status)
         End If
+        svcController.Close()
 
     End Sub
 
@@ -45,6 +46,7 @@ Public Class WindowsUtil
         Else
             Log.logEvent("Cannot stop " & serviceName & ", it is not running: " & svcController.Status)
         End If
+        svcController.Close()
     End Sub
     Public Shared Function OS_Version() As String
         Dim OS As OperatingSystem
@@ -62,8 +64,8 @@ Public Class WindowsUtil
                         Case 0
                             Ver = "Windows 95"
                         Case 10
-                            Select Case .Version.Revision.ToString
-                                Case "2222A"
+                            Select Case .Version.Build
+                                Case 2222
                                     Ver = "Windows 98 Second Edition"
                                 Case Else
                                     Ver = "Windows 98"
@@ -97,7 +99,7 @@ Public Class WindowsUtil
     Public Shared Function SaveMemory() As Integer
         ' Passing -1 for both sizes asks Windows to trim as many pages as possible from this
         ' process's working set; the result is nonzero on success and 0 on failure.
-        Return SetProcessWorkingSetSize(Process.GetCurrentProcess.Handle, -1, -1)
+        Return SetProcessWorkingSetSize(Process.GetCurrentProcess.Handle, New IntPtr(-1), New IntPtr(-1))
     End Function
 
     Public Shared Function isProcessRunning(ByVal processName As String) As Boolean
@@ -137,8 +139,11 @@ Public Class WindowsUtil
             myProcess.Kill()
             ' Kill only starts termination; success means the process exited within KILL_TIMEOUT.
             success = myProcess.WaitForExit(KILL_TIMEOUT)
+        Catch ex As InvalidOperationException
+            ' The process has already exited, so it is no longer running.
+            Return True
         Catch ex As Exception
-            ' Any exception, such as access denied, counts as not killed.
+            ' Any other exception, such as access denied, counts as not killed.
             Return False
         End Try
         Return success

@@ -15,6 +15,7 @@ Public Class WordUtil
         Dim i As Integer
         zipSignature = New Byte() {80, 75, 3, 4}
         documentBytes = FileUtil.ReadFile(documentName)
+        If documentBytes.Length < 4 Then Return False
         For i = 0 To 3
             If Not zipSignature(i) = documentBytes(i) Then Return False
         Next

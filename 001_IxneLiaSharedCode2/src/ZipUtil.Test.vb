@@ -18,6 +18,21 @@ Public Class ZipUtilTest
     End Sub
 
     <Test()> _
+    Public Sub ExtractZipFile_WithFolders()
+        ' An archive with a folder entry and a file inside a subfolder.
+        Dim zipFilename As String = Path.Combine(myTempDirectory, "folders.zip")
+        Dim zipStream As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(zipFilename))
+        zipStream.PutNextEntry(New ICSharpCode.SharpZipLib.Zip.ZipEntry("empty/"))
+        zipStream.PutNextEntry(New ICSharpCode.SharpZipLib.Zip.ZipEntry("bin/app.txt"))
+        zipStream.Write(New Byte() {65}, 0, 1)
+        zipStream.Close()
+        Dim destination As String = Path.Combine(myTempDirectory, "folders")
+        ZipUtil.extractZipFile(zipFilename, destination)
+        Assert.IsTrue(Directory.Exists(Path.Combine(destination, "empty")))
+        Assert.AreEqual(New Byte() {65}, File.ReadAllBytes(Path.Combine(destination, "bin/app.txt")))
+    End Sub
+
+    <Test()> _
     Public Sub ReplaceZipEntry()
         Dim zipFilename As String = Path.Combine(myTestDirectory, "zipTest.zip")
         Dim newZipFilename As String = Path.Combine(myTempDirectory, "zipTest.zip")

@@ -3,8 +3,8 @@ Imports ICSharpCode.SharpZipLib
 Public Class ZipUtil
 
     ''' <summary>
-    ''' Entries are written beneath destinationDirectory and replace files of the same name. Each
-    ''' copy reads the stream until that entry's data ends.
+    ''' Entries are written beneath destinationDirectory and replace files of the same name; the
+    ''' folders they lie in are created. Each copy reads the stream until that entry's data ends.
     ''' </summary>
     Public Shared Sub extractZipFile(ByVal zipFilename As String, _
      ByVal destinationDirectory As String)
@@ -15,14 +15,20 @@ Public Class ZipUtil
             Dim entryPath As String
             Try
                 entryPath = getEntryPath(destinationDirectory, ze.Name)
+                IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(entryPath))
+                If Not ze.IsDirectory Then
+                    Dim fout As New IO.FileStream(entryPath, IO.FileMode.Create)
+                    Try
+                        StreamUtil.writeInToOut(instream, fout)
+                    Finally
+                        fout.Close()
+                    End Try
+                End If
             Catch
                 ' The stream is closed before rethrowing so the archive file is released.
                 instream.Close()
                 Throw
             End Try
-            Dim fout As New IO.FileStream(entryPath, IO.FileMode.Create)
-            StreamUtil.writeInToOut(instream, fout)
-            fout.Close()
             ze = instream.GetNextEntry()
         End While
         instream.Close()
@@ -62,19 +68,25 @@ Public Class ZipUtil
         Dim outputStream As New Zip.ZipOutputStream(tempStream)
         ' A ZipEntry represents a file in the ZIP archive
 
-        Dim ze As Zip.ZipEntry = zf.GetNextEntry()
-        While Not ze Is Nothing
-            If ze.Name.Equals(entryName) Then
-                Dim newEntry As New Zip.ZipEntry(entryName)
-                outputStream.PutNextEntry(newEntry)
-                outputStream.Write(entryBytes, 0, entryBytes.Length)
-            Else
-                Dim newEntry As New Zip.ZipEntry(ze.Name)
-                outputStream.PutNextEntry(newEntry)
-                StreamUtil.writeInToOut(zf, outputStream)
-            End If
-            ze = zf.GetNextEntry()
-        End While
+        Try
+            Dim ze As Zip.ZipEntry = zf.GetNextEntry()
+            While Not ze Is Nothing
+                If ze.Name.Equals(entryName) Then
+                    Dim newEntry As New Zip.ZipEntry(entryName)
+                    outputStream.PutNextEntry(newEntry)
+                    outputStream.Write(entryBytes, 0, entryBytes.Length)
+                Else
+                    Dim newEntry As New Zip.ZipEntry(ze.Name)
+                    outputStream.PutNextEntry(newEntry)
+                    StreamUtil.writeInToOut(zf, outputStream)
+                End If
+                ze = zf.GetNextEntry()
+            End While
+        Catch
+            ' The archive file is released before rethrowing.
+            zf.Close()
+            Throw
+        End Try
         ' Closing writes the central directory. ToArray still works afterwards on the closed
         ' MemoryStream.
         outputStream.Close()
@@ -112,7 +124,10 @@ Public Class ZipUtil
 
         Dim zipFile As New Zip.ZipFile(filename)
         Dim zipEntry As Zip.ZipEntry = zipFile.GetEntry(entryName)
-        If zipEntry Is Nothing Then Return Nothing
+        If zipEntry Is Nothing Then
+            zipFile.Close()
+            Return Nothing
+        End If
 
         Dim stream As IO.Stream = zipFile.GetInputStream(zipEntry)
         Dim fileReader As New IO.BinaryReader(stream)
