@@ -5,7 +5,7 @@ set -e
 root=$(cd "$(dirname "$0")" && pwd)
 out=${1:-/tmp/ixnelia}
 mkdir -p "$out"
-for project in 002_IxneLiaUpdateAgent3/src/IxneLiaUpdateAgent3.vbproj \
+for project in IxneLiaUpdateAgent3/src/IxneLiaUpdateAgent3.vbproj \
                stubs/DistributionServer/DistributionServer.vbproj stubs/Word/Word.vbproj; do
   dotnet build -nologo -v q "$root/$project" -o "$out"
 done
