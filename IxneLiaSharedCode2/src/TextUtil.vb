@@ -79,12 +79,12 @@ Public Class TextUtil
     Public Shared Function GetTextSize(ByVal text As String, _
         ByRef theLabel As Label) As Drawing.SizeF
 
-        Dim gomputer As Drawing.Graphics
+        Dim labelGraphics As Drawing.Graphics
         Dim sizef As Drawing.SizeF
 
-        gomputer = theLabel.CreateGraphics()
-        sizef = gomputer.MeasureString(text, theLabel.Font)
-        gomputer.Dispose()
+        labelGraphics = theLabel.CreateGraphics()
+        sizef = labelGraphics.MeasureString(text, theLabel.Font)
+        labelGraphics.Dispose()
         Return sizef
 
     End Function

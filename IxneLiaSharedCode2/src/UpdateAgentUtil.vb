@@ -349,9 +349,9 @@ Public Class UpdateAgentUtil
                         ' Items are named Item1, Item2 and so on in copyList order, so readers
                         ' must match the Item prefix, not one fixed name.
                         Dim PostNode As XmlElement = xmlDoc.CreateElement("Item" & index)
-                        Dim PostAttributes As XmlAttribute = xmlDoc.CreateAttribute("FromDir")
-                        PostAttributes.Value = item.FromDir
-                        PostNode.Attributes.Append(PostAttributes)
+                        Dim FromDir As XmlAttribute = xmlDoc.CreateAttribute("FromDir")
+                        FromDir.Value = item.FromDir
+                        PostNode.Attributes.Append(FromDir)
                         Dim ToDir As XmlAttribute = xmlDoc.CreateAttribute("ToDir")
                         ToDir.Value = item.ToDir
                         PostNode.Attributes.Append(ToDir)
@@ -410,10 +410,10 @@ Public Class UpdateAgentUtil
     Public Shared Sub createIxneLiaDirInComAppData()
 
         ' VersionInfoPath lies under this folder.
-        Dim xmlFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "IxneLia")
-        If Not File.Exists(xmlFile) Then
-            Directory.CreateDirectory(xmlFile)
-            FileUtil.setAccessControlToFolderorFile(xmlFile)
+        Dim ixneLiaFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "IxneLia")
+        If Not File.Exists(ixneLiaFolder) Then
+            Directory.CreateDirectory(ixneLiaFolder)
+            FileUtil.setAccessControlToFolderorFile(ixneLiaFolder)
         End If
     End Sub
 End Class

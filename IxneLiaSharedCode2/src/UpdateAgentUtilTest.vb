@@ -35,43 +35,43 @@ Public Class UpdateAgentUtilTest
 
     <Test()> _
     Public Sub testCalculateLong()
-        Dim bittybye, littlebye As Object
-        littlebye = "0.0.0"
-        bittybye = "0.0.1"
-        Assert.IsTrue(UpdateAgentUtil.calculateLong(littlebye) < UpdateAgentUtil.calculateLong(bittybye))
-        bittybye = "1.0.0"
-        littlebye = "1.0.1"
-        Assert.IsTrue(UpdateAgentUtil.calculateLong(bittybye) < UpdateAgentUtil.calculateLong(littlebye))
-        bittybye = "1.0.0"
-        littlebye = "1.1.0"
-        Assert.IsTrue(UpdateAgentUtil.calculateLong(bittybye) < UpdateAgentUtil.calculateLong(littlebye))
-        bittybye = "1.0.0"
-        littlebye = "1.1.1"
-        Assert.IsTrue(UpdateAgentUtil.calculateLong(bittybye) < UpdateAgentUtil.calculateLong(littlebye))
-        bittybye = "1.0.0"
-        littlebye = "2.0.0"
-        Assert.IsTrue(UpdateAgentUtil.calculateLong(bittybye) < UpdateAgentUtil.calculateLong(littlebye))
-        bittybye = "1.1.1"
-        littlebye = "2.2.2"
-        Assert.IsTrue(UpdateAgentUtil.calculateLong(bittybye) < UpdateAgentUtil.calculateLong(littlebye))
-        bittybye = "1.0.101"
-        littlebye = "1.0.102"
-        Assert.IsTrue(UpdateAgentUtil.calculateLong(bittybye) < UpdateAgentUtil.calculateLong(littlebye))
-        bittybye = "1.0.501"
-        littlebye = "1.0.502"
-        Assert.IsTrue(UpdateAgentUtil.calculateLong(bittybye) < UpdateAgentUtil.calculateLong(littlebye))
-        bittybye = "1.0.1000"
+        Dim version1, version2 As Object
+        version2 = "0.0.0"
+        version1 = "0.0.1"
+        Assert.IsTrue(UpdateAgentUtil.calculateLong(version2) < UpdateAgentUtil.calculateLong(version1))
+        version1 = "1.0.0"
+        version2 = "1.0.1"
+        Assert.IsTrue(UpdateAgentUtil.calculateLong(version1) < UpdateAgentUtil.calculateLong(version2))
+        version1 = "1.0.0"
+        version2 = "1.1.0"
+        Assert.IsTrue(UpdateAgentUtil.calculateLong(version1) < UpdateAgentUtil.calculateLong(version2))
+        version1 = "1.0.0"
+        version2 = "1.1.1"
+        Assert.IsTrue(UpdateAgentUtil.calculateLong(version1) < UpdateAgentUtil.calculateLong(version2))
+        version1 = "1.0.0"
+        version2 = "2.0.0"
+        Assert.IsTrue(UpdateAgentUtil.calculateLong(version1) < UpdateAgentUtil.calculateLong(version2))
+        version1 = "1.1.1"
+        version2 = "2.2.2"
+        Assert.IsTrue(UpdateAgentUtil.calculateLong(version1) < UpdateAgentUtil.calculateLong(version2))
+        version1 = "1.0.101"
+        version2 = "1.0.102"
+        Assert.IsTrue(UpdateAgentUtil.calculateLong(version1) < UpdateAgentUtil.calculateLong(version2))
+        version1 = "1.0.501"
+        version2 = "1.0.502"
+        Assert.IsTrue(UpdateAgentUtil.calculateLong(version1) < UpdateAgentUtil.calculateLong(version2))
+        version1 = "1.0.1000"
         ' The third part is not scaled, so 1.0.1000 gives 1,000,001,000 and 1.0.1001 one more.
-        littlebye = "1.0.1001"
-        Assert.IsTrue(UpdateAgentUtil.calculateLong(bittybye) < UpdateAgentUtil.calculateLong(littlebye))
-        bittybye = "1.1.1000"
-        littlebye = "1.1.1001"
-        Assert.IsTrue(UpdateAgentUtil.calculateLong(bittybye) < UpdateAgentUtil.calculateLong(littlebye))
+        version2 = "1.0.1001"
+        Assert.IsTrue(UpdateAgentUtil.calculateLong(version1) < UpdateAgentUtil.calculateLong(version2))
+        version1 = "1.1.1000"
+        version2 = "1.1.1001"
+        Assert.IsTrue(UpdateAgentUtil.calculateLong(version1) < UpdateAgentUtil.calculateLong(version2))
         ' Low word 410065408 plus 2 times 2^32 makes 9,000,000,000, the value of 9.0.0 at a
         ' billion per major unit.
         Dim checkLong As New Decimal(410065408, 2, 0, False, 0)
-        bittybye = "9.0.0"
-        Assert.AreEqual(checkLong, UpdateAgentUtil.calculateLong(bittybye))
+        version1 = "9.0.0"
+        Assert.AreEqual(checkLong, UpdateAgentUtil.calculateLong(version1))
 
     End Sub
 
