@@ -46,7 +46,7 @@ Public Class CollectionUtil
     ''' <returns>The stack with the object removed</returns>
     Public Shared Function RemoveFromStack(ByVal objToRemove As Object, ByVal fromStack As Stack) As Stack
         Dim tempStack As Stack = New Stack()
-        Dim tempObject As Object = New Object()
+        Dim tempObject As Object
         ' Every equal element is removed, not just the first. The input ends empty, and
         ' ReverseStack restores the original order.
         While fromStack.Count > 0

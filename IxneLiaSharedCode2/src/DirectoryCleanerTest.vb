@@ -43,7 +43,7 @@ Partial Public Class DirectoryCleanerTest
     <Test(), Explicit()> _
     <Category("Manual")> _
     Public Sub purgeFolder_FileOlderThanMaxAgeDays()
-        Dim max_Age_Days As New Integer
+        Dim max_Age_Days As Integer
         max_Age_Days = 1
         Dim file_Name As String = "WordControllerTest-1.doc"
 
@@ -68,7 +68,7 @@ Partial Public Class DirectoryCleanerTest
     <Test(), Explicit()> _
     <Category("Manual")> _
     Public Sub purgeFolder_FileLessThanMaxAgeDays()
-        Dim max_Age_Days As New Integer
+        Dim max_Age_Days As Integer
         max_Age_Days = 1
         Dim file_Name As String = "today.txt"
 

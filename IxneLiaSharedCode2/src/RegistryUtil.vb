@@ -49,7 +49,6 @@ Public Class RegistryUtil
             ByVal location As AccessType)
 
         Dim rkey As RegistryKey = Nothing
-        Dim ivalue As Integer
 
         Select Case location
             Case AccessType.LocalMachine
@@ -74,8 +73,7 @@ Public Class RegistryUtil
 
         ' Integers are stored as DWORD values; anything else is stored as its string form.
         If value.GetType Is GetType(Integer) Then
-            ivalue = Convert.ToInt32(value)
-            rkey.SetValue(name, ivalue)
+            rkey.SetValue(name, value)
         Else
             rkey.SetValue(name, value.ToString)
         End If

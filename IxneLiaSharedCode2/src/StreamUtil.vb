@@ -9,7 +9,7 @@ Public Class StreamUtil
     Public Shared Function streamToByteArray(ByRef stream As Stream) As Byte()
         Dim bufferSize As Int32 = 2048
         Dim buffer(bufferSize) As Byte
-        Dim bytesRead As New Int32
+        Dim bytesRead As Int32
         Dim outStream As New MemoryStream
 
         bytesRead = stream.Read(buffer, 0, bufferSize)
@@ -31,7 +31,7 @@ Public Class StreamUtil
     Public Shared Sub writeInToOut(ByRef instream As Stream, ByRef outstream As Stream)
         Dim bufferSize As Int32 = 2048
         Dim buffer(bufferSize) As Byte
-        Dim bytesRead As New Int32
+        Dim bytesRead As Int32
 
         bytesRead = instream.Read(buffer, 0, bufferSize)
         Do While bytesRead > 0

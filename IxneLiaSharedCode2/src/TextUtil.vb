@@ -188,12 +188,12 @@ Public Class TextUtil
 
             ' The strings are parsed as numbers here; out-of-range parts make the DateTime
             ' constructor throw.
-            Return CType(New DateTime(CType(year, Integer), _
-                                      CType(month, Integer), _
-                                      CType(day, Integer), _
-                                      CType(hour, Integer), _
-                                      CType(minute, Integer), _
-                                      CType(second, Integer)), Date)
+            Return New DateTime(CType(year, Integer), _
+                                CType(month, Integer), _
+                                CType(day, Integer), _
+                                CType(hour, Integer), _
+                                CType(minute, Integer), _
+                                CType(second, Integer))
         Catch ex As Exception
             ' On any parse failure the details go to the console and the function returns Nothing,
             ' which for Date is DateTime.MinValue.

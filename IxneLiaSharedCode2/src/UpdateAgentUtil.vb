@@ -391,9 +391,9 @@ Public Class UpdateAgentUtil
             For Each content As XmlNode In xDoc.SelectNodes("//Package")
                 ' If several nodes match, the last one wins.
                 If content.Attributes("Name").Value = packageName Then
-                    installedPackage.Name = content.Attributes("Name").Value.ToString()
-                    installedPackage.Path = content.Attributes("Path").Value.ToString()
-                    installedPackage.Vesion = content.Attributes("Version").Value.ToString()
+                    installedPackage.Name = content.Attributes("Name").Value
+                    installedPackage.Path = content.Attributes("Path").Value
+                    installedPackage.Vesion = content.Attributes("Version").Value
                 End If
             Next
 

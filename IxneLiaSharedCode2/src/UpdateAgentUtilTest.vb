@@ -67,9 +67,8 @@ Public Class UpdateAgentUtilTest
         version1 = "1.1.1000"
         version2 = "1.1.1001"
         Assert.IsTrue(UpdateAgentUtil.calculateLong(version1) < UpdateAgentUtil.calculateLong(version2))
-        ' Low word 410065408 plus 2 times 2^32 makes 9,000,000,000, the value of 9.0.0 at a
-        ' billion per major unit.
-        Dim checkLong As New Decimal(410065408, 2, 0, False, 0)
+        ' 9,000,000,000 is the value of 9.0.0 at a billion per major unit.
+        Dim checkLong As Decimal = 9000000000D
         version1 = "9.0.0"
         Assert.AreEqual(checkLong, UpdateAgentUtil.calculateLong(version1))
 

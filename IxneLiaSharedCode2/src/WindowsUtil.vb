@@ -13,7 +13,6 @@ Public Class WindowsUtil
     Public Shared KILL_TIMEOUT As Short = 10000 '10 seconds
 
     Public Shared Function getPrinterNames() As ArrayList
-        Dim printdoc As New System.Drawing.Printing.PrintDocument
         Dim list As New ArrayList
         For Each printer As String In PrinterSettings.InstalledPrinters
             Log.logEvent("loading windows printer - " & printer)

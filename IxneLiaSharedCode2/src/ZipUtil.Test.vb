@@ -40,7 +40,7 @@ Public Class ZipUtilTest
         ' The test works on a copy so the shared test archive stays unchanged.
         File.Copy(zipFilename, newZipFilename)
         Dim oldZipBytes As Byte() = FileUtil.ReadFile(newZipFilename)
-        Dim newEntryBytes As Byte() = New Byte() {CByte(51), CByte(51)}
+        Dim newEntryBytes As Byte() = New Byte() {51, 51}
         ZipUtil.replaceZipEntry(newZipFilename, entryName, newEntryBytes)
         Dim newZipBytes As Byte() = FileUtil.ReadFile(newZipFilename)
         Dim entryFromNewZipBytes As Byte() = ZipUtil.getZipEntry(newZipBytes, entryName)
