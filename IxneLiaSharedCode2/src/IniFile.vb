@@ -69,7 +69,7 @@ Public Class IniFile
             ' The bytes are decoded in the system ANSI code page, as the Ansi declares above do.
             Dim chars As String = Encoding.Default.GetString(b, 0, ret)
             For I = 0 To chars.Length - 1
-                If Not chars(I) = ChrW(0) Then
+                If Not chars(I) = ControlChars.NullChar Then
                     myStr.Append(chars(I))
                 Else
                     If myStr.Length > 0 Then

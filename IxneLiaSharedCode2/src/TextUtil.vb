@@ -22,7 +22,7 @@ Public Class TextUtil
 
     Public Shared Function RemoveCartridgeReturns(ByVal text As String) As String
         ' Removes only CR LF pairs; a lone CR or LF stays in the text.
-        Return text.Replace(ChrW(13) + ChrW(10), "")
+        Return text.Replace(vbCrLf, "")
     End Function
 
     Public Shared Function RemoveHTMLComments(ByVal htmlText As String) As String

@@ -14,16 +14,16 @@ Imports NUnit.Framework
     End Sub
 
     <Test()> Public Sub RemoveCarriageReturns()
-        Assert.AreEqual(TextUtil.RemoveCartridgeReturns(ChrW(13) + ChrW(10)), "")
-        Assert.AreEqual(TextUtil.RemoveCartridgeReturns(ChrW(13) + ChrW(10) + "A"), "A")
-        Assert.AreEqual(TextUtil.RemoveCartridgeReturns("A" + ChrW(13) + ChrW(10)), "A")
-        Assert.AreEqual(TextUtil.RemoveCartridgeReturns(ChrW(13) + ChrW(10) + "A" + ChrW(13) + ChrW(10)), "A")
+        Assert.AreEqual(TextUtil.RemoveCartridgeReturns(vbCrLf), "")
+        Assert.AreEqual(TextUtil.RemoveCartridgeReturns(vbCrLf + "A"), "A")
+        Assert.AreEqual(TextUtil.RemoveCartridgeReturns("A" + vbCrLf), "A")
+        Assert.AreEqual(TextUtil.RemoveCartridgeReturns(vbCrLf + "A" + vbCrLf), "A")
     End Sub
 
     <Test()> Public Sub RemoveAllHTML()
         ' CR LF around the tags and a trailing comment are all stripped, leaving only the inner
         ' text.
-        Assert.AreEqual(TextUtil.RemoveAllHTML(ChrW(13) + ChrW(10) + "<html>asdf</html>" + ChrW(13) + ChrW(10) + "<!--comments-->"), "asdf")
+        Assert.AreEqual(TextUtil.RemoveAllHTML(vbCrLf + "<html>asdf</html>" + vbCrLf + "<!--comments-->"), "asdf")
     End Sub
 
     <Test()> Public Sub N2B()
